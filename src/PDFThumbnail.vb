@@ -28,8 +28,8 @@ Module PDFThumbnail
         Dim numPages As Integer
         Dim retOpen As Integer
         ' The template images used to frame the thumbnails
-        Dim templateImagePortraitPath As String = Application.StartupPath & "\pdftemplate_portrait.gif"
-        Dim templateImageLandscapePath As String = Application.StartupPath & "\pdftemplate_landscape.gif"
+        Dim templateImagePortraitPath As String = Path.Combine(Application.StartupPath, "pdftemplate_portrait.gif")
+        Dim templateImageLandscapePath As String = Path.Combine(Application.StartupPath, "pdftemplate_landscape.gif")
 
         ' The Try wraps the whole loop, so the first failing document ends the run and later files
         ' are not processed.
