@@ -6,10 +6,11 @@ Namespace Acrobat
         Private fileName As String
         Private info As String
 
-        ' Returns non-zero when pdfinfo can open the file as a PDF, 0 when it cannot.
+        ' Returns non-zero when pdfinfo can open the file as a PDF, 0 when it cannot. pdfinfo lists
+        ' the size of every page, which the pages then read.
         Public Function Open(path As String) As Integer
             fileName = path
-            Dim pdfinfo As Process = Poppler.Run("pdfinfo", """" & path & """")
+            Dim pdfinfo As Process = Poppler.Run("pdfinfo", String.Format("-f 1 -l {0} ""{1}""", Integer.MaxValue, path))
             info = pdfinfo.StandardOutput.ReadToEnd()
             pdfinfo.WaitForExit()
             Return If(pdfinfo.ExitCode = 0, 1, 0)
@@ -21,7 +22,7 @@ Namespace Acrobat
 
         ' Pages are counted from 0.
         Public Function AcquirePage(pageIndex As Integer) As CAcroPDPage
-            Return New CAcroPDPage(fileName, pageIndex + 1)
+            Return New CAcroPDPage(fileName, pageIndex + 1, info)
         End Function
 
         Public Sub Close()
@@ -33,17 +34,17 @@ Namespace Acrobat
     Public Class CAcroPDPage
         Private ReadOnly fileName As String
         Private ReadOnly pageNumber As Integer
+        Private ReadOnly info As String
 
-        Friend Sub New(fileName As String, pageNumber As Integer)
+        Friend Sub New(fileName As String, pageNumber As Integer, info As String)
             Me.fileName = fileName
             Me.pageNumber = pageNumber
+            Me.info = info
         End Sub
 
         ' The page's width (X) and height (Y) in points.
         Public Function GetSize() As Object
-            Dim pdfinfo As Process = Poppler.Run("pdfinfo", String.Format("-f {0} -l {0} ""{1}""", pageNumber, fileName))
-            Dim size As Match = Regex.Match(pdfinfo.StandardOutput.ReadToEnd(), "size:\s+([\d.]+) x ([\d.]+)")
-            pdfinfo.WaitForExit()
+            Dim size As Match = Regex.Match(info, "Page\s+" & pageNumber & " size:\s+([\d.]+) x ([\d.]+)")
             Return New Point(CInt(Val(size.Groups(1).Value)), CInt(Val(size.Groups(2).Value)))
         End Function
 
