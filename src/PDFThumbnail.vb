@@ -116,7 +116,7 @@ Module PDFThumbnail
                     graphicsBitmap.DrawImage(thumbnailBitmap, 2, 2, thumbPageSizeY, thumbPageSizeX)
 
                     ' Paste the template image on the outputBitmap, leave a transparent boarder around the actual thumbnail
-                    graphicsBitmap.DrawImage(templateImage, 0, 0)
+                    graphicsBitmap.DrawImage(templateBitmap, 0, 0)
 
                     ' Save the file out to disk as a .PNG
                     outputBitmap.Save(pngFileName, ImageFormat.Png)
