@@ -39,9 +39,9 @@ Module PDFThumbnail
             ' Loop files in the path
             For i = 0 To pdfName.Length - 1
                 filePath = pdfName(i)
-                ' The thumbnail is written beside the source file, with the same name and a .png
-                ' extension.
-                pngFileName = Path.ChangeExtension(pdfName(i).ToString(), ".png")
+                ' The thumbnail is written to the pngOutputPath folder, with the source file's name
+                ' and a .png extension.
+                pngFileName = Path.Combine(pngOutputPath, Path.ChangeExtension(Path.GetFileName(pdfName(i).ToString()), ".png"))
                 ' Create the Acrobat.PDDOC COM object
                 pddoc = CreateObject("AcroExch.PDDoc")
                 ' Check to make sure the file opens

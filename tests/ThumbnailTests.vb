@@ -2,6 +2,8 @@ Public Class ThumbnailTests
     Implements IDisposable
 
     Private ReadOnly folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
+    Private ReadOnly config As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PDFThumbnail.exe.config")
+    Private ReadOnly settings As String = File.ReadAllText(config)
 
     ' Writes a one-page PDF of that size in points, its page filled black.
     Private Sub WritePdf(name As String, width As Integer, height As Integer)
@@ -26,10 +28,14 @@ Public Class ThumbnailTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Directory.Delete(folder, True)
+        File.WriteAllText(config, settings)
     End Sub
 
     <Fact>
-    Public Sub FramesAThumbnailOfEachFirstPageBesideItsPdf()
+    Public Sub FramesAThumbnailOfEachFirstPageInThePngOutputPath()
+        ' The settings name the folder the program starts in for the PDFs, and a folder in it for the PNGs.
+        Directory.CreateDirectory(Path.Combine(folder, "thumbnails"))
+        File.WriteAllText(config, settings.Replace("""pngOutputPath"" value="".""", """pngOutputPath"" value=""thumbnails"""))
         WritePdf("portrait.pdf", 200, 300)
         WritePdf("landscape.pdf", 300, 200)
         WritePdf("square.pdf", 250, 250)
@@ -41,9 +47,9 @@ Public Class ThumbnailTests
         AssertFramedThumbnail(output, "square", New Size(59, 45))
     End Sub
 
-    ' The PNG beside the PDF is announced, has the frame's size, and shows the page inside the frame.
+    ' The PNG in the output folder is announced, has the frame's size, and shows the page inside the frame.
     Private Sub AssertFramedThumbnail(output As String, name As String, size As Size)
-        Dim png = Path.Combine(".", name & ".png")
+        Dim png = Path.Combine("thumbnails", name & ".png")
         Assert.Contains("Generated thumbnail... " & png, output)
         Using thumbnail As New Bitmap(Path.Combine(folder, png))
             Assert.Equal(size, thumbnail.Size)
