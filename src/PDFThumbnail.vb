@@ -123,17 +123,22 @@ Module PDFThumbnail
 
                     Console.WriteLine("Generated thumbnail... {0}", pngFileName)
 
-                    ' Dispose graphics object
+                    ' Dispose graphics object and the bitmaps
                     graphicsBitmap.Dispose()
-
-                    ' Close the PDF document
-                    pddoc.Close()
-
-                    ' Release the various COM objects to avoid memory leaks.
-                    Marshal.ReleaseComObject(page)
-                    Marshal.ReleaseComObject(rect)
-                    Marshal.ReleaseComObject(pddoc)
+                    outputBitmap.Dispose()
+                    thumbnailBitmap.Dispose()
+                    templateImage.Dispose()
+                    templateBitmap.Dispose()
+                    pdfClipBitmap.Dispose()
                 End If
+
+                ' Close the PDF document
+                pddoc.Close()
+
+                ' Release the various COM objects to avoid memory leaks.
+                Marshal.ReleaseComObject(page)
+                Marshal.ReleaseComObject(rect)
+                Marshal.ReleaseComObject(pddoc)
             Next
 
             ' Catch any errors
