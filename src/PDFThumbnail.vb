@@ -79,7 +79,6 @@ Module PDFThumbnail
 
                     Dim currentTemplateImagePath As String
                     Dim templateBitmap As Bitmap
-                    Dim templateImage As Image
 
                     ' If y is not greater than x (a landscape image) swtich
                     ' the dimensions for the tumbnail and change image
@@ -97,7 +96,6 @@ Module PDFThumbnail
                     End If
 
                     templateBitmap = New Bitmap(currentTemplateImagePath)
-                    templateImage = Image.FromFile(currentTemplateImagePath)
 
                     ' The page is scaled to exactly these pixel sizes, so its own aspect ratio is
                     ' not kept, only the orientation.
@@ -127,7 +125,6 @@ Module PDFThumbnail
                     graphicsBitmap.Dispose()
                     outputBitmap.Dispose()
                     thumbnailBitmap.Dispose()
-                    templateImage.Dispose()
                     templateBitmap.Dispose()
                     pdfClipBitmap.Dispose()
                 End If
