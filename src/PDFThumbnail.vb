@@ -72,10 +72,8 @@ Module PDFThumbnail
                 If iData.GetDataPresent(DataFormats.Bitmap) Then
                     ' Get the bitmap from the clipboard with the data
                     Dim pdfClipBitmap As Bitmap = CType(iData.GetData(DataFormats.Bitmap), Bitmap)
-                    ' Despite the names, thumbPageSizeY is always passed as the width and
-                    ' thumbPageSizeX as the height.
-                    Dim thumbPageSizeY As Integer = 38
-                    Dim thumbPageSizeX As Integer = 52
+                    Dim thumbWidth As Integer = 38
+                    Dim thumbHeight As Integer = 52
 
                     Dim currentTemplateImagePath As String
                     Dim templateBitmap As Bitmap
@@ -90,19 +88,19 @@ Module PDFThumbnail
                         currentTemplateImagePath = templateImageLandscapePath
                         ' Swap the two sizes with XOR, so the landscape thumbnail becomes 52 wide
                         ' by 38 high instead of 38 by 52.
-                        thumbPageSizeY = thumbPageSizeY Xor thumbPageSizeX
-                        thumbPageSizeX = thumbPageSizeY Xor thumbPageSizeX
-                        thumbPageSizeY = thumbPageSizeY Xor thumbPageSizeX
+                        thumbWidth = thumbWidth Xor thumbHeight
+                        thumbHeight = thumbWidth Xor thumbHeight
+                        thumbWidth = thumbWidth Xor thumbHeight
                     End If
 
                     templateBitmap = New Bitmap(currentTemplateImagePath)
 
                     ' The page is scaled to exactly these pixel sizes, so its own aspect ratio is
                     ' not kept, only the orientation.
-                    Dim thumbnailBitmap As Image = pdfClipBitmap.GetThumbnailImage(thumbPageSizeY, thumbPageSizeX, Nothing, Nothing)
+                    Dim thumbnailBitmap As Image = pdfClipBitmap.GetThumbnailImage(thumbWidth, thumbHeight, Nothing, Nothing)
 
                     ' Create a output bitmap object with with the thumbnail dimensions
-                    Dim outputBitmap As New Bitmap(thumbPageSizeY + 7, thumbPageSizeX + 7, PixelFormat.Format32bppArgb)
+                    Dim outputBitmap As New Bitmap(thumbWidth + 7, thumbHeight + 7, PixelFormat.Format32bppArgb)
 
                     ' Make the default background transparent
                     templateBitmap.MakeTransparent()
@@ -111,7 +109,7 @@ Module PDFThumbnail
                     Dim graphicsBitmap As Graphics = Graphics.FromImage(outputBitmap)
 
                     ' Paste the thumbnailBitmap into the graphicsBitmap
-                    graphicsBitmap.DrawImage(thumbnailBitmap, 2, 2, thumbPageSizeY, thumbPageSizeX)
+                    graphicsBitmap.DrawImage(thumbnailBitmap, 2, 2, thumbWidth, thumbHeight)
 
                     ' Paste the template image on the outputBitmap, leave a transparent boarder around the actual thumbnail
                     graphicsBitmap.DrawImage(templateBitmap, 0, 0)
