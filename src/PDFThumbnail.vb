@@ -41,7 +41,7 @@ Module PDFThumbnail
                 filePath = pdfName(i)
                 ' The thumbnail is written to the pngOutputPath folder, with the source file's name
                 ' and a .png extension.
-                pngFileName = Path.Combine(pngOutputPath, Path.ChangeExtension(Path.GetFileName(pdfName(i).ToString()), ".png"))
+                pngFileName = Path.Combine(pngOutputPath, Path.ChangeExtension(Path.GetFileName(filePath), ".png"))
                 ' Create the Acrobat.PDDOC COM object
                 pddoc = CreateObject("AcroExch.PDDoc")
                 ' Check to make sure the file opens
